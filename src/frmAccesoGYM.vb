@@ -36,7 +36,7 @@ Public Class frmAccesoGYM
     Public Sub New()
 
         Me.Shape = New Telerik.WinControls.RoundRectShape(12)
-        Me.BorderColor = Color.Gray
+        Me.BorderColor = System.Drawing.Color.Gray
         Me.BorderWidth = 0
 
         InitializeComponent()
@@ -62,8 +62,8 @@ Public Class frmAccesoGYM
         ' In both cases the display shows "NO EXISTE" and no visit is recorded.
         If idCli <> 0 Then
 
-            lblNombreCliente.ForeColor = Color.Black
-            lblSaldo.ForeColor = Color.Black
+            lblNombreCliente.ForeColor = System.Drawing.Color.Black
+            lblSaldo.ForeColor = System.Drawing.Color.Black
 
             Using conn As SqlConnection = New SqlConnection(StringConection)
                 Try
@@ -93,7 +93,7 @@ Public Class frmAccesoGYM
                                     ' Only a strictly positive balance turns red. Zero and
                                     ' negative balances stay black.
                                     If CDbl(saldo) > 0 Then
-                                        lblSaldo.ForeColor = Color.Red
+                                        lblSaldo.ForeColor = System.Drawing.Color.Red
                                     End If
 
                                     If Not IsDBNull(dtrCliente("FechaProximoPago")) Then
@@ -138,8 +138,8 @@ Public Class frmAccesoGYM
         Else
             ' The not-found case also resets the balance colour, so a red amount from the previous
             ' member does not carry over.
-            lblNombreCliente.ForeColor = Color.Red
-            lblSaldo.ForeColor = Color.Black
+            lblNombreCliente.ForeColor = System.Drawing.Color.Red
+            lblSaldo.ForeColor = System.Drawing.Color.Black
             nombre = "NO EXISTE"
             observaciones = ""
             PictureFoto.Image = Nothing
