@@ -48,6 +48,7 @@ Public Class frmAccesoGYM
     ''' UI thread through Me.Invoke.
     ''' </summary>
     Private Delegate Sub _delegadoMuestraMensaje(ByVal idCli As Integer)
+    Private Delegate Sub _delegadoPonerImagen(ByVal bmp As Object)
 
     Private Sub MostrarMensaje(ByVal idCli As Integer)
 
@@ -57,13 +58,15 @@ Public Class frmAccesoGYM
         Dim saldo As String = ""
         Dim foto As Image = Nothing
         Dim proximoPago As String = ""
+        Dim colorNombre As System.Drawing.Color
+        Dim colorSaldo As System.Drawing.Color
 
         ' An id of 0 means either no enrolled fingerprint matched or the one-minute timer reset.
         ' In both cases the display shows "NO EXISTE" and no visit is recorded.
         If idCli <> 0 Then
 
-            lblNombreCliente.ForeColor = System.Drawing.Color.Black
-            lblSaldo.ForeColor = System.Drawing.Color.Black
+            colorNombre = System.Drawing.Color.Black
+            colorSaldo = System.Drawing.Color.Black
 
             Using conn As SqlConnection = New SqlConnection(StringConection)
                 Try
@@ -93,7 +96,7 @@ Public Class frmAccesoGYM
                                     ' Only a strictly positive balance turns red. Zero and
                                     ' negative balances stay black.
                                     If CDbl(saldo) > 0 Then
-                                        lblSaldo.ForeColor = System.Drawing.Color.Red
+                                        colorSaldo = System.Drawing.Color.Red
                                     End If
 
                                     If Not IsDBNull(dtrCliente("FechaProximoPago")) Then
@@ -138,29 +141,35 @@ Public Class frmAccesoGYM
         Else
             ' The not-found case also resets the balance colour, so a red amount from the previous
             ' member does not carry over.
-            lblNombreCliente.ForeColor = System.Drawing.Color.Red
-            lblSaldo.ForeColor = System.Drawing.Color.Black
+            colorNombre = System.Drawing.Color.Red
+            colorSaldo = System.Drawing.Color.Black
             nombre = "NO EXISTE"
             observaciones = ""
-            PictureFoto.Image = Nothing
+            foto = Nothing
             fechaAlta = "--"
             proximoPago = "--"
             saldo = "$0.00"
         End If
 
 
-        ' Everything above has already run on the calling thread. The invoked call repeats the
-        ' query, but with ya now 1 it skips the insert.
+        ' Everything above has already run on the calling thread and touched no control. The
+        ' invoked call repeats the query, but with ya now 1 it skips the insert; this pass's photo
+        ' is not shown, so it is released.
         If lblNombreCliente.InvokeRequired Then
             Dim x As New _delegadoMuestraMensaje(AddressOf MostrarMensaje)
             Me.Invoke(x, New Object() {(idCli)})
+            If Not foto Is Nothing Then foto.Dispose()
         Else
+            lblNombreCliente.ForeColor = colorNombre
+            lblSaldo.ForeColor = colorSaldo
             lblNombreCliente.Text = nombre
             lblMensaje.Text = observaciones
             lblFechaIngreso.Text = fechaAlta
             lblFechaProxPago.Text = proximoPago
             lblSaldo.Text = saldo
+            Dim fotoAnterior As Image = PictureFoto.Image
             PictureFoto.Image = foto
+            If Not fotoAnterior Is Nothing Then fotoAnterior.Dispose()
             ' Clearing the flag here, on the UI pass only, re-arms the insert for the next
             ' fingerprint.
             ya = 0
@@ -169,9 +178,9 @@ Public Class frmAccesoGYM
     End Sub
 
     Private Sub CambiaCursor(ByVal vcursor As System.Windows.Forms.Cursor)
-        ' Any control on the form shares the UI thread, so checking imagenHuella decides
-        ' marshalling for the form's cursor too.
-        If imagenHuella.InvokeRequired Then
+        ' The form itself decides marshalling: imagenHuella is hidden, so it may have no handle
+        ' of its own to tell the UI thread by.
+        If Me.InvokeRequired Then
             Dim x As New _delegadoCambiaCursor(AddressOf CambiaCursor)
             Me.Invoke(x, New Object() {(vcursor)})
         Else
@@ -264,7 +273,14 @@ Public Class frmAccesoGYM
     ''' imagenHuella is created with Visible = False, so this image is stored but not shown.
     ''' </summary>
     Private Sub ponerImagen(ByVal bmp As Object)
-        imagenHuella.Image = bmp
+        If Me.InvokeRequired Then
+            Dim x As New _delegadoPonerImagen(AddressOf ponerImagen)
+            Me.Invoke(x, New Object() {(bmp)})
+        Else
+            Dim anterior As Image = imagenHuella.Image
+            imagenHuella.Image = bmp
+            If Not anterior Is Nothing Then anterior.Dispose()
+        End If
     End Sub
 
     ' Funcionalidad   : Este metodo se ejecuta cuando se genera la muestra.

@@ -15,6 +15,8 @@ Public Class BaseDeDatos
     Public Sub New()
         ' The kiosk's own culture, as LANG=es_MX.UTF-8 gives it: balances in pesos.
         Globalization.CultureInfo.DefaultThreadCurrentCulture = New Globalization.CultureInfo("es-MX")
+        ' A control touched off the thread that made it then throws, as .NET does under a debugger.
+        Control.CheckForIllegalCrossThreadCalls = True
         Dim srv As New Servidor()
         srv.EjecutarScript(File.ReadAllText("gimnasio.sql"))
         srv.Iniciar()

@@ -12,6 +12,18 @@ Public Class KioskoTests
                                  k.Form.lblFechaProxPago.Text, k.Form.lblMensaje.Text})
     End Function
 
+    ' Waits for the message box that the kiosk shows, closes it and returns its text.
+    Private Shared Function MensajeMostrado() As String
+        Dim caja As Form = Nothing
+        Assert.True(Kiosko.Esperar(Function()
+                                       caja = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) TypeOf f IsNot frmAccesoGYM)
+                                       Return caja IsNot Nothing
+                                   End Function))
+        Dim texto As String = CStr(caja.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(caja))
+        caja.Invoke(New Action(AddressOf caja.Close))
+        Return texto
+    End Function
+
     <Fact>
     Public Sub AlArrancarMuestraLaVentanaYElLectorCaptura()
         Using k As New Kiosko()
@@ -107,19 +119,21 @@ Public Class KioskoTests
         Using k As New Kiosko()
             Dim antes As Integer = BaseDeDatos.Visitas()
             BaseDeDatos.Sql("ALTER TABLE ClienteAccesoGYM RENAME TO Cerrada")
+            ' Mono's MessageBox, shown from the reader's thread, takes the kiosk's window as its
+            ' owner, which Windows does not do.
+            Control.CheckForIllegalCrossThreadCalls = False
             Try
                 k.Poner(BaseDeDatos.HuellaAna)
-                Dim caja As Form = Nothing
-                Assert.True(Kiosko.Esperar(Function()
-                                               caja = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) TypeOf f IsNot frmAccesoGYM)
-                                               Return caja IsNot Nothing
-                                           End Function))
-                Dim texto As String = CStr(caja.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(caja))
-                Assert.Contains("ClienteAccesoGYM", texto)
-                caja.Invoke(New Action(AddressOf caja.Close))
+                Assert.Contains("ClienteAccesoGYM", MensajeMostrado())
                 k.Escanear(New Byte() {})
                 Assert.Equal("Ana López", Tarjeta(k)(0))
+                ' A server that doesn't answer is shown too, once the connection gives up.
+                k.Form.StringConection = k.Form.StringConection.Replace("SQLEXPRESS2005", "APAGADO")
+                k.Poner(BaseDeDatos.HuellaAna)
+                Assert.NotEmpty(MensajeMostrado())
+                k.Poner(New Byte() {})
             Finally
+                Control.CheckForIllegalCrossThreadCalls = True
                 BaseDeDatos.Sql("ALTER TABLE Cerrada RENAME TO ClienteAccesoGYM")
             End Try
             Assert.Equal(antes, BaseDeDatos.Visitas())

@@ -21,8 +21,8 @@ Namespace My
         <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
          Global.System.Configuration.SpecialSettingAttribute(Global.System.Configuration.SpecialSetting.ConnectionString),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("Data Source=.\SQLEXPRESS2005;Initial Catalog=gimnasio;Persist Security Info=True;Us"& _ 
-            "er ID=sa;Password=<PASSWORD>;Connection Timeout=0;MultipleActiveResultSets=True")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("Data Source=.\SQLEXPRESS2005;Initial Catalog=gimnasio;Persist Security Info=True;Co"& _ 
+            "nnection Timeout=15;MultipleActiveResultSets=True")>  _
         Public ReadOnly Property eFactRALNEZO_CFDiConnectionString() As String
             Get
                 Return CType(Me("eFactRALNEZO_CFDiConnectionString"),String)
