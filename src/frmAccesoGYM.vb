@@ -364,14 +364,14 @@ Public Class frmAccesoGYM
         Return bm
     End Function
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmAccesoGYM_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' init must run first; if it fails to create the capture object, IniciarCaptura does
         ' nothing.
         init()
         IniciarCaptura()
     End Sub
 
-    Private Sub frmBuscar_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub frmAccesoGYM_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         ' Stops the reader so it raises no further events into a closing form.
         PararCaptura()
     End Sub
