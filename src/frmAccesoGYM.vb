@@ -44,8 +44,8 @@ Public Class frmAccesoGYM
 
     Private Delegate Sub _delegadoCambiaCursor(ByVal vcursor As System.Windows.Forms.Cursor)
     ''' <summary>
-    ''' Signatures match MostrarMensaje and CambiaCursor so each method can marshal itself onto the
-    ''' UI thread through Me.Invoke.
+    ''' Signatures match MostrarMensaje, CambiaCursor and ponerImagen so each method can marshal
+    ''' itself onto the UI thread through Me.Invoke.
     ''' </summary>
     Private Delegate Sub _delegadoMuestraMensaje(ByVal idCli As Integer)
     Private Delegate Sub _delegadoPonerImagen(ByVal bmp As Object)
@@ -157,7 +157,7 @@ Public Class frmAccesoGYM
         ' is not shown, so it is released.
         If lblNombreCliente.InvokeRequired Then
             Dim x As New _delegadoMuestraMensaje(AddressOf MostrarMensaje)
-            Me.Invoke(x, New Object() {(idCli)})
+            Me.Invoke(x, New Object() {idCli})
             If Not foto Is Nothing Then foto.Dispose()
         Else
             lblNombreCliente.ForeColor = colorNombre
@@ -182,7 +182,7 @@ Public Class frmAccesoGYM
         ' of its own to tell the UI thread by.
         If Me.InvokeRequired Then
             Dim x As New _delegadoCambiaCursor(AddressOf CambiaCursor)
-            Me.Invoke(x, New Object() {(vcursor)})
+            Me.Invoke(x, New Object() {vcursor})
         Else
             Me.Cursor = vcursor
         End If
@@ -275,7 +275,7 @@ Public Class frmAccesoGYM
     Private Sub ponerImagen(ByVal bmp As Object)
         If Me.InvokeRequired Then
             Dim x As New _delegadoPonerImagen(AddressOf ponerImagen)
-            Me.Invoke(x, New Object() {(bmp)})
+            Me.Invoke(x, New Object() {bmp})
         Else
             Dim anterior As Image = imagenHuella.Image
             imagenHuella.Image = bmp
@@ -320,10 +320,9 @@ Public Class frmAccesoGYM
                                 While dtrHuella.Read()
 
                                     'Revisamos si coincide con la guardada
-                                    Dim ms As New MemoryStream(CType(dtrHuella("IndiceDerecho"), Byte()))
                                     ' One Template object is reused; each row's bytes overwrite
                                     ' the previous ones before Verify.
-                                    plantilla.DeSerialize(ms.ToArray())
+                                    plantilla.DeSerialize(CType(dtrHuella("IndiceDerecho"), Byte()))
 
                                     verificador.Verify(features, plantilla, resultado)
 
